@@ -225,7 +225,7 @@ Module Module1
         ' HD.dat is pipe-delimited. Field 1 is the key shared with EN.dat and AM.dat, and field 5
         ' is the status; Active and ActiveC share an index. The 1,800,000 cap keeps the counter
         ' inside the 2,000,000 bound.
-        While sr.Peek <> -1 And Calls_Count < 1800000
+        While sr IsNot Nothing AndAlso sr.Peek <> -1 And Calls_Count < 1800000
             line = sr.ReadLine
             Dim parse As String() = line.Split("|"c)
             Calls_Count += 1
@@ -247,7 +247,7 @@ Module Module1
         ' AM.dat uses the same key in field 1, with the class in field 5. ClassH and ClassC share
         ' an index and are searched with the same window as HD, so AM.dat must follow EN.dat's
         ' order as closely as HD.dat does.
-        While sr1.Peek <> -1 And Calls_Count < 1800000
+        While sr1 IsNot Nothing AndAlso sr1.Peek <> -1 And Calls_Count < 1800000
             Calls_Count += 1
             line = sr1.ReadLine
             Dim parse As String() = line.Split("|"c)
@@ -266,7 +266,7 @@ Module Module1
         Dim sr2 As System.IO.StreamReader = System.IO.File.OpenText(fileName)
         ' ZIP_COORD.csv columns are zip, latitude and longitude. A header line, if present, is
         ' stored as an ordinary row.
-        While sr2.Peek <> -1 And Calls_Count < 1800000
+        While sr2 IsNot Nothing AndAlso sr2.Peek <> -1 And Calls_Count < 1800000
             line = sr2.ReadLine
             Calls_Count += 1
             Dim parse As String() = line.Split(","c)
@@ -284,7 +284,7 @@ Module Module1
         Console.WriteLine("Reading County File")
         fileName = AppDomain.CurrentDomain.BaseDirectory & "ZIP_COUNTY.csv"
         Dim sr3 As System.IO.StreamReader = System.IO.File.OpenText(fileName)
-        While sr3.Peek <> -1
+        While sr3 IsNot Nothing AndAlso sr3.Peek <> -1
             line = sr3.ReadLine
             Calls_Count += 1
             Dim parse As String() = line.Split(","c)
@@ -293,7 +293,7 @@ Module Module1
             ' dropped, and for a duplicated zip only the first slot gets a county. Each row may
             ' scan all 100,001 slots, so the worst case is rows × 100,000 comparisons.
             For i = 1 To ZCode.Length
-                If ZCode(i).ToString = parse(3).ToString.Trim Then
+                If ZCode(i) = parse(3).ToString.Trim Then
                     ZCounty(i) = parse(4).ToString.Trim
                     ' Pushing the loop variable past the upper bound ends the For loop at its next
                     ' test. Every search below exits the same way.
@@ -313,7 +313,7 @@ Module Module1
         Dim sr4 As System.IO.StreamReader = System.IO.File.OpenText(fileName)
         Console.WriteLine("Reading FCC database file:" & fileName)
 
-        While sr4.Peek <> -1
+        While sr4 IsNot Nothing AndAlso sr4.Peek <> -1
             lineCount += 1
             If lineCount > 20000 Then
                 permitnumber = lineCount - 19000
@@ -325,10 +325,10 @@ Module Module1
             Dim parse As String() = line.Split("|"c)
             ' Only an exact, case-sensitive match of the typed prefix selects records. Input other
             ' than A, K, N, W or ALL leaves every count at zero.
-            If parse(4).Substring(0, 1) = "A" And CALLSIGN = "A" Or CALLSIGN = "ALL" Then
+            If parse(4).Substring(0, 1) = "A" And (CALLSIGN = "A" Or CALLSIGN = "ALL") Then
 
-                For i = permitnumber To Active.Length
-                    If parse(1).ToString = Active(i).ToString Then
+                For i = permitnumber To Active.Length - 1
+                    If parse(1).ToString = Active(i) Then
                         ' Only licences whose first matching HD status is "A", in either case, are
                         ' kept.
                         If ActiveC(i).ToUpper = "A" Then
@@ -345,7 +345,7 @@ Module Module1
                                     ' compared, so a nine-digit zip such as 123456789 looks up
                                     ' 12345. With no match, latitude, longitude and county stay
                                     ' empty in the output row.
-                                    If ZCode(zipIndex).ToString = parse(18).Substring(0, 5) Then
+                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
                                         ALat(ACount) = ZLat(zipIndex).ToString
                                         ALon(ACount) = ZLong(zipIndex).ToString
                                         ALC(ACount) = ZCounty(zipIndex).ToString
@@ -371,10 +371,10 @@ Module Module1
                 Next
 
             End If
-            If parse(4).Substring(0, 1) = "K" And CALLSIGN = "K" Or CALLSIGN = "ALL" Then
+            If parse(4).Substring(0, 1) = "K" And (CALLSIGN = "K" Or CALLSIGN = "ALL") Then
 
-                For i = permitnumber To Active.Length
-                    If parse(1).ToString = Active(i).ToString Then
+                For i = permitnumber To Active.Length - 1
+                    If parse(1).ToString = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             KCount += 1
                             If parse.Length > 17 Then
@@ -382,7 +382,7 @@ Module Module1
                                 KName(KCount) = parse(7)
                                 KAdd(KCount) = (parse(16) & ", " & parse(17))
                                 For zipIndex = 1 To ZCode.Length
-                                    If ZCode(zipIndex).ToString = parse(18).Substring(0, 5) Then
+                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
                                         KLat(KCount) = ZLat(zipIndex).ToString
                                         KLon(KCount) = ZLong(zipIndex).ToString
                                         KLC(KCount) = ZCounty(zipIndex).ToString
@@ -404,10 +404,10 @@ Module Module1
 
             End If
 
-            If parse(4).Substring(0, 1) = "N" And CALLSIGN = "N" Or CALLSIGN = "ALL" Then
+            If parse(4).Substring(0, 1) = "N" And (CALLSIGN = "N" Or CALLSIGN = "ALL") Then
 
-                For i = permitnumber To Active.Length
-                    If parse(1).ToString = Active(i).ToString Then
+                For i = permitnumber To Active.Length - 1
+                    If parse(1).ToString = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             NCount += 1
                             If parse.Length > 17 Then
@@ -415,7 +415,7 @@ Module Module1
                                 NName(NCount) = parse(7)
                                 NAdd(NCount) = (parse(16) & ", " & parse(17))
                                 For zipIndex = 1 To ZCode.Length
-                                    If ZCode(zipIndex).ToString = parse(18).Substring(0, 5) Then
+                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
                                         NLat(NCount) = ZLat(zipIndex).ToString
                                         NLon(NCount) = ZLong(zipIndex).ToString
                                         NLC(NCount) = ZCounty(zipIndex).ToString
@@ -434,9 +434,9 @@ Module Module1
                     End If
                 Next
             End If
-            If parse(4).Substring(0, 1) = "W" And CALLSIGN = "W" Or CALLSIGN = "ALL" Then
-                For i = permitnumber To Active.Length
-                    If parse(1).ToString = Active(i).ToString Then
+            If parse(4).Substring(0, 1) = "W" And (CALLSIGN = "W" Or CALLSIGN = "ALL") Then
+                For i = permitnumber To Active.Length - 1
+                    If parse(1).ToString = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             WCount += 1
                             If parse.Length > 17 Then
@@ -445,7 +445,7 @@ Module Module1
                                 WAdd(WCount) = (parse(16) & ", " & parse(17))
 
                                 For zipIndex = 1 To ZCode.Length
-                                    If ZCode(zipIndex).ToString = parse(18).Substring(0, 5) Then
+                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
                                         WLat(WCount) = ZLat(zipIndex).ToString
                                         WLon(WCount) = ZLong(zipIndex).ToString
                                         WLC(WCount) = ZCounty(zipIndex).ToString
@@ -525,7 +525,6 @@ Module Module1
                             sw.Write(ControlChars.Cr & msg)
                         End If
                     Next
-                    sw.WriteLine(msg)
                     sw.Close()
 
                 End If
@@ -570,7 +569,6 @@ Module Module1
                         End If
                     Next
 
-                    sw.WriteLine(msg)
                     sw.Close()
 
                 End If
@@ -615,7 +613,6 @@ Module Module1
                         End If
                     Next
 
-                    sw.WriteLine(msg)
                     sw.Close()
 
                 End If
@@ -658,7 +655,6 @@ Module Module1
                         End If
                     Next
 
-                    sw.WriteLine(msg)
                     sw.Close()
 
                 End If
