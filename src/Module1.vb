@@ -159,9 +159,10 @@ Module Module1
                 System.IO.File.Delete(AppDomain.CurrentDomain.BaseDirectory & "l_amat.zip")
                 Console.WriteLine(AppDomain.CurrentDomain.BaseDirectory & "l_amat.zipFile Deleted")
             End If
-            Console.WriteLine("Downloading from https://data.fcc.gov/download/pub/uls/complete/l_amat.zip")
+            Dim FCCURL As String = System.Configuration.ConfigurationManager.AppSettings("FCCURL")
+            Console.WriteLine("Downloading from " & FCCURL)
             Console.WriteLine("This is a BIG file - it might take several minutes")
-            My.Computer.Network.DownloadFile("https://data.fcc.gov/download/pub/uls/complete/l_amat.zip",
+            My.Computer.Network.DownloadFile(FCCURL,
                                         System.AppDomain.CurrentDomain.BaseDirectory & "l_amat.zip")
             Console.WriteLine("Download from FCC website complete")
         Else
