@@ -12,8 +12,8 @@ Public Class CreateFilesTests
         Dim written = {"K4ZZ1,NAME 1,CITY, ST,42.3576,-71.0684,E,Suffolk",
                        "KC1AB,NAME 2,CITY, ST,42.3576,-71.0684,T,Suffolk"}
         For digit = 0 To 9
-            Dim callHasDigit = Function(row As String) row.Split(","c)(0).Contains(digit.ToString)
-            Assert.Equal(written.Where(callHasDigit), Rows("K" & digit))
+            Dim digitText = digit.ToString
+            Assert.Equal(written.Where(Function(row) row.Split(","c)(0).Contains(digitText)), Rows("K" & digitText))
         Next
     End Sub
 
