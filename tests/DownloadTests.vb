@@ -9,13 +9,12 @@ Public Class DownloadTests
         Using site As New Net.HttpListener
             site.Prefixes.Add(url.Substring(0, url.LastIndexOf("/"c) + 1))
             site.Start()
-            Dim serve = Task.Run(Sub()
-                                     Dim response = site.GetContext().Response
-                                     response.OutputStream.Write(served, 0, served.Length)
-                                     response.Close()
-                                 End Sub)
+            Task.Run(Sub()
+                         Dim response = site.GetContext().Response
+                         response.OutputStream.Write(served, 0, served.Length)
+                         response.Close()
+                     End Sub)
             Run("Y", "N", "K")
-            Assert.True(serve.IsCompleted, "nothing was downloaded")
         End Using
 
         Assert.Equal(served, File.ReadAllBytes(Folder & "l_amat.zip"))
