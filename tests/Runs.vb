@@ -1,4 +1,4 @@
-' The tests share the program's folder and the console, so they run one at a time.
+' The tests share the program's folder, so they run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
