@@ -7,10 +7,6 @@ Module Module1
     ''' program's own directory.
     ''' </summary>
     Sub Main()
-        ' Any failing statement is skipped and execution carries on with the next one. A missing
-        ' file, a short record or an index past an array end therefore leaves values unset instead
-        ' of stopping the run, and the output can be incomplete without any message.
-        On Error Resume Next
         Console.WriteLine("AMATEUR RADIO FCC CALL SIGN DATABASE PARSING PROGRAM")
         Console.WriteLine("(C)2022 Jane Sample N0CALL jsample@radio.example")
         Console.WriteLine("")
@@ -176,8 +172,7 @@ Module Module1
         If unzip.ToUpper = "Y" Then
             ' On .NET Framework, ExtractToDirectory fails when a file it would write already
             ' exists, so each listed name is removed first. An archive entry whose name is still
-            ' on disk stops the extraction at that entry, and the run then goes on with whatever
-            ' files are present.
+            ' on disk stops the extraction, and the run, at that entry.
             If System.IO.File.Exists(AppDomain.CurrentDomain.BaseDirectory & "AM.dat") Then
                 System.IO.File.Delete(AppDomain.CurrentDomain.BaseDirectory & "AM.dat")
                 Console.WriteLine(AppDomain.CurrentDomain.BaseDirectory & "AM.datFile Deleted")
@@ -293,7 +288,7 @@ Module Module1
             ' and stores column 4 beside it. County rows whose zip is not in ZIP_COORD.csv are
             ' dropped, and for a duplicated zip only the first slot gets a county. Each row may
             ' scan all 100,001 slots, so the worst case is rows × 100,000 comparisons.
-            For i = 1 To ZCode.Length
+            For i = 1 To ZCode.Length - 1
                 If ZCode(i) = parse(3).ToString.Trim Then
                     ZCounty(i) = parse(4).ToString.Trim
                     ' Pushing the loop variable past the upper bound ends the For loop at its next
@@ -341,23 +336,23 @@ Module Module1
                                 ACall(ACount) = parse(4)
                                 AName(ACount) = parse(7)
                                 AAdd(ACount) = (parse(16) & ", " & parse(17))
-                                For zipIndex = 1 To ZCode.Length
+                                For zipIndex = 1 To ZCode.Length - 1
                                     ' Only the first five characters of the zip field are
                                     ' compared, so a nine-digit zip such as 123456789 looks up
                                     ' 12345. With no match, latitude, longitude and county stay
                                     ' empty in the output row.
-                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
+                                    If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
                                         ALat(ACount) = ZLat(zipIndex).ToString
                                         ALon(ACount) = ZLong(zipIndex).ToString
-                                        ALC(ACount) = ZCounty(zipIndex).ToString
+                                        ALC(ACount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
                                 Next
                             End If
                             ' This uses the same start window as the status search. With no match
                             ' in AM data, the class column stays empty.
-                            For classIndex = permitnumber To ClassH.Length
-                                If parse(1).ToString = ClassH(classIndex).ToString Then
+                            For classIndex = permitnumber To ClassH.Length - 1
+                                If parse(1).ToString = ClassH(classIndex) Then
                                     AClass(ACount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If
@@ -382,17 +377,17 @@ Module Module1
                                 KCall(KCount) = parse(4)
                                 KName(KCount) = parse(7)
                                 KAdd(KCount) = (parse(16) & ", " & parse(17))
-                                For zipIndex = 1 To ZCode.Length
-                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
+                                For zipIndex = 1 To ZCode.Length - 1
+                                    If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
                                         KLat(KCount) = ZLat(zipIndex).ToString
                                         KLon(KCount) = ZLong(zipIndex).ToString
-                                        KLC(KCount) = ZCounty(zipIndex).ToString
+                                        KLC(KCount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
                                 Next
                             End If
-                            For classIndex = permitnumber To ClassH.Length
-                                If parse(1).ToString = ClassH(classIndex).ToString Then
+                            For classIndex = permitnumber To ClassH.Length - 1
+                                If parse(1).ToString = ClassH(classIndex) Then
                                     KClass(KCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If
@@ -415,17 +410,17 @@ Module Module1
                                 NCall(NCount) = parse(4)
                                 NName(NCount) = parse(7)
                                 NAdd(NCount) = (parse(16) & ", " & parse(17))
-                                For zipIndex = 1 To ZCode.Length
-                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
+                                For zipIndex = 1 To ZCode.Length - 1
+                                    If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
                                         NLat(NCount) = ZLat(zipIndex).ToString
                                         NLon(NCount) = ZLong(zipIndex).ToString
-                                        NLC(NCount) = ZCounty(zipIndex).ToString
+                                        NLC(NCount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
                                 Next
                             End If
-                            For classIndex = permitnumber To ClassH.Length
-                                If parse(1).ToString = ClassH(classIndex).ToString Then
+                            For classIndex = permitnumber To ClassH.Length - 1
+                                If parse(1).ToString = ClassH(classIndex) Then
                                     NClass(NCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If
@@ -445,17 +440,17 @@ Module Module1
                                 WName(WCount) = parse(7)
                                 WAdd(WCount) = (parse(16) & ", " & parse(17))
 
-                                For zipIndex = 1 To ZCode.Length
-                                    If ZCode(zipIndex).ToString = Left(parse(18), 5) Then
+                                For zipIndex = 1 To ZCode.Length - 1
+                                    If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
                                         WLat(WCount) = ZLat(zipIndex).ToString
                                         WLon(WCount) = ZLong(zipIndex).ToString
-                                        WLC(WCount) = ZCounty(zipIndex).ToString
+                                        WLC(WCount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
                                 Next
                             End If
-                            For classIndex = permitnumber To ClassH.Length
-                                If parse(1).ToString = ClassH(classIndex).ToString Then
+                            For classIndex = permitnumber To ClassH.Length - 1
+                                If parse(1).ToString = ClassH(classIndex) Then
                                     WClass(WCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If

@@ -41,21 +41,22 @@ Public Class CreateFilesTests
     End Sub
 
     <Fact>
-    Public Sub ZipMissingFromZipCoordOrShortLeavesCoordinatesAndCountyEmpty()
-        Lay({"HD.dat", HD(1, "A"), HD(2, "A"), HD(3, "A")},
-            {"AM.dat", AM(1, "E"), AM(2, "E"), AM(3, "E")},
-            {"EN.dat", EN(1, "K1AB", "99999"), EN(2, "K1CD", ""), EN(3, "K1EF", "021")},
+    Public Sub ZipMissingFromZipCoordOrShortOrCountyOrClassMissingLeavesItsColumnsEmpty()
+        Lay({"HD.dat", HD(1, "A"), HD(2, "A"), HD(3, "A"), HD(4, "A")},
+            {"AM.dat", AM(1, "E"), AM(2, "E"), AM(4, "E")},
+            {"EN.dat", EN(1, "K1AB", "99999"), EN(2, "K1CD", ""), EN(3, "K1EF", "021"), EN(4, "K1GH", "10001")},
             ZipCoord, ZipCounty)
         Run("N", "N", "K")
 
-        Assert.Equal({"K1AB,NAME 1,CITY, ST,,,E,", "K1CD,NAME 2,CITY, ST,,,E,", "K1EF,NAME 3,CITY, ST,,,E,"}, Rows("K1"))
+        Assert.Equal({"K1AB,NAME 1,CITY, ST,,,E,", "K1CD,NAME 2,CITY, ST,,,E,", "K1EF,NAME 3,CITY, ST,,,,", "K1GH,NAME 4,CITY, ST,40.7506,-73.9972,E,"}, Rows("K1"))
     End Sub
 
     <Fact>
-    Public Sub RunWithoutTheZipFilesEndsAndWritesRowsWithoutCoordinates()
-        Lay({"HD.dat", HD(1, "A")}, {"AM.dat", AM(1, "E")}, {"EN.dat", EN(1, "K1AB")})
-        Run("N", "N", "K")
+    Public Sub RunWithoutTheZipFilesStopsNamingTheFileAndKeepsTheEarlierFiles()
+        Lay({"FCCDATABASEK1.csv", "earlier"}, {"HD.dat", HD(1, "A")}, {"AM.dat", AM(1, "E")}, {"EN.dat", EN(1, "K1AB")})
+        Dim output = Run("N", "N", "K")
 
-        Assert.Equal({"K1AB,NAME 1,CITY, ST,,,E,"}, Rows("K1"))
+        Assert.Contains("ZIP_COORD.csv", output.Substring(output.IndexOf("Reading Zips")))
+        Assert.Equal({"earlier"}, File.ReadAllLines(Folder & "FCCDATABASEK1.csv"))
     End Sub
 End Class

@@ -21,6 +21,16 @@ Public Class DownloadTests
     End Sub
 
     <Fact>
+    Public Sub FailedDownloadStopsTheRunAndKeepsTheEarlierFiles()
+        Lay({"FCCDATABASEK1.csv", "earlier"}, {"HD.dat", HD(1, "A")}, {"AM.dat", AM(1, "E")}, {"EN.dat", EN(1, "K1AB")}, ZipCoord, ZipCounty)
+        Dim output = Run("Y", "Y", "K")
+
+        Assert.DoesNotContain("Download from FCC website complete", output)
+        Assert.True(File.Exists(Folder & "HD.dat"))
+        Assert.Equal({"earlier"}, File.ReadAllLines(Folder & "FCCDATABASEK1.csv"))
+    End Sub
+
+    <Fact>
     Public Sub UnzipReplacesTheOldDatFilesAndWritesTheZippedRecords()
         Lay({"HD.dat", HD(1, "A")}, {"AM.dat", AM(1, "E")}, {"EN.dat", EN(1, "K1OLD")}, ZipCoord, ZipCounty)
         Using zip = IO.Compression.ZipFile.Open(Folder & "l_amat.zip", IO.Compression.ZipArchiveMode.Create)

@@ -23,8 +23,8 @@ Friend Module Runs
         Next
     End Sub
 
-    ''' <summary>The zip files: 02108 has both, 99999 a county only.</summary>
-    Friend ReadOnly ZipCoord As String() = {"ZIP_COORD.csv", "02108,42.3576,-71.0684"}
+    ''' <summary>The zip files: 02108 has both, 10001 coordinates only, 99999 a county only.</summary>
+    Friend ReadOnly ZipCoord As String() = {"ZIP_COORD.csv", "02108,42.3576,-71.0684", "10001,40.7506,-73.9972"}
     Friend ReadOnly ZipCounty As String() = {"ZIP_COUNTY.csv", "MA,25,025,02108,Suffolk", "XX,99,999,99999,Nowhere"}
 
     Friend Function HD(key As Integer, status As String) As String
@@ -39,7 +39,7 @@ Friend Module Runs
         Return "EN|" & key & "|||" & callSign & "|L|L" & key & "|NAME " & key & "|||||||||CITY|ST|" & zip & "||||"
     End Function
 
-    ''' <summary>Answers the three questions and waits for Main to end; returns what it printed.</summary>
+    ''' <summary>Answers the three questions and waits for Main to end; returns what it printed, and why it stopped.</summary>
     Friend Function Run(ParamArray answers As String()) As String
         Dim setup As New AppDomainSetup With {.ApplicationBase = Folder, .ConfigurationFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile}
         Dim program = AppDomain.CreateDomain("ParseCallsigns", Nothing, setup)
@@ -55,7 +55,12 @@ Friend Module Runs
         Dim output As New StringWriter
         Console.SetIn(New StringReader(CStr(AppDomain.CurrentDomain.GetData("answers"))))
         Console.SetOut(output)
-        ParseCallsigns.Module1.Main()
+        Try
+            ParseCallsigns.Module1.Main()
+        Catch stopped As Exception
+            ' A started program prints why it stopped; the tests read it with the rest.
+            output.WriteLine(stopped.Message)
+        End Try
         AppDomain.CurrentDomain.SetData("output", output.ToString)
     End Sub
 
