@@ -221,7 +221,7 @@ Module Module1
         ' HD.dat is pipe-delimited. Field 1 is the key shared with EN.dat and AM.dat, and field 5
         ' is the status; Active and ActiveC share an index. The 1,800,000 cap keeps the counter
         ' inside the 2,000,000 bound.
-        While sr IsNot Nothing AndAlso sr.Peek <> -1 And Calls_Count < 1800000
+        While sr.Peek <> -1 And Calls_Count < 1800000
             line = sr.ReadLine
             Dim parse As String() = line.Split("|"c)
             Calls_Count += 1
@@ -243,7 +243,7 @@ Module Module1
         ' AM.dat uses the same key in field 1, with the class in field 5. ClassH and ClassC share
         ' an index and are searched with the same window as HD, so AM.dat must follow EN.dat's
         ' order as closely as HD.dat does.
-        While sr1 IsNot Nothing AndAlso sr1.Peek <> -1 And Calls_Count < 1800000
+        While sr1.Peek <> -1 And Calls_Count < 1800000
             Calls_Count += 1
             line = sr1.ReadLine
             Dim parse As String() = line.Split("|"c)
@@ -262,7 +262,7 @@ Module Module1
         Dim sr2 As System.IO.StreamReader = System.IO.File.OpenText(fileName)
         ' ZIP_COORD.csv columns are zip, latitude and longitude. A header line, if present, is
         ' stored as an ordinary row.
-        While sr2 IsNot Nothing AndAlso sr2.Peek <> -1 And Calls_Count < 1800000
+        While sr2.Peek <> -1 And Calls_Count < 1800000
             line = sr2.ReadLine
             Calls_Count += 1
             Dim parse As String() = line.Split(","c)
@@ -280,7 +280,7 @@ Module Module1
         Console.WriteLine("Reading County File")
         fileName = AppDomain.CurrentDomain.BaseDirectory & "ZIP_COUNTY.csv"
         Dim sr3 As System.IO.StreamReader = System.IO.File.OpenText(fileName)
-        While sr3 IsNot Nothing AndAlso sr3.Peek <> -1
+        While sr3.Peek <> -1
             line = sr3.ReadLine
             Calls_Count += 1
             Dim parse As String() = line.Split(","c)
@@ -309,7 +309,7 @@ Module Module1
         Dim sr4 As System.IO.StreamReader = System.IO.File.OpenText(fileName)
         Console.WriteLine("Reading FCC database file:" & fileName)
 
-        While sr4 IsNot Nothing AndAlso sr4.Peek <> -1
+        While sr4.Peek <> -1
             lineCount += 1
             If lineCount > 20000 Then
                 permitnumber = lineCount - 19000
