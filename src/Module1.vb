@@ -287,7 +287,7 @@ Module Module1
             ' For each county row, this finds the first ZCode equal to the trimmed zip in column 3
             ' and stores column 4 beside it. County rows whose zip is not in ZIP_COORD.csv are
             ' dropped, and for a duplicated zip only the first slot gets a county. Each row may
-            ' scan all 100,001 slots, so the worst case is rows × 100,000 comparisons.
+            ' scan all 100,000 slots from 1, so the worst case is rows × 100,000 comparisons.
             For i = 1 To ZCode.Length - 1
                 If ZCode(i) = parse(3).ToString.Trim Then
                     ZCounty(i) = parse(4).ToString.Trim
