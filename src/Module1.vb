@@ -31,7 +31,6 @@ Module Module1
         Dim NCount As Long
         Dim WCount As Long
         Dim Calls_Count As Long
-        Dim FCCPATH As String = AppDomain.CurrentDomain.BaseDirectory
         Dim line As String
         Dim lineCount As Long
 
