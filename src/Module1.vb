@@ -224,8 +224,8 @@ Module Module1
             line = sr.ReadLine
             Dim parse As String() = line.Split("|"c)
             Calls_Count += 1
-            Active(Calls_Count) = parse(1).ToString
-            ActiveC(Calls_Count) = parse(5).ToString
+            Active(Calls_Count) = parse(1)
+            ActiveC(Calls_Count) = parse(5)
             If Calls_Count Mod 100 = 0 Then
                 Console.Write("Active Licenses found: " & Calls_Count.ToString)
                 Console.SetCursorPosition(0, Console.CursorTop)
@@ -246,8 +246,8 @@ Module Module1
             Calls_Count += 1
             line = sr1.ReadLine
             Dim parse As String() = line.Split("|"c)
-            ClassH(Calls_Count) = parse(1).ToString
-            ClassC(Calls_Count) = parse(5).ToString
+            ClassH(Calls_Count) = parse(1)
+            ClassC(Calls_Count) = parse(5)
             If Calls_Count Mod 100 = 0 Then
                 Console.Write("License classes found and matched: " & Calls_Count.ToString)
                 Console.SetCursorPosition(0, Console.CursorTop)
@@ -265,9 +265,9 @@ Module Module1
             line = sr2.ReadLine
             Calls_Count += 1
             Dim parse As String() = line.Split(","c)
-            ZCode(Calls_Count) = parse(0).ToString
-            ZLat(Calls_Count) = parse(1).ToString
-            ZLong(Calls_Count) = parse(2).ToString
+            ZCode(Calls_Count) = parse(0)
+            ZLat(Calls_Count) = parse(1)
+            ZLong(Calls_Count) = parse(2)
             If Calls_Count Mod 100 = 0 Then
                 Console.Write("Zip Codes Read: " & Calls_Count.ToString)
                 Console.SetCursorPosition(0, Console.CursorTop)
@@ -288,8 +288,8 @@ Module Module1
             ' dropped, and for a duplicated zip only the first slot gets a county. Each row may
             ' scan all 100,000 slots from 1, so the worst case is rows × 100,000 comparisons.
             For i = 1 To ZCode.Length - 1
-                If ZCode(i) = parse(3).ToString.Trim Then
-                    ZCounty(i) = parse(4).ToString.Trim
+                If ZCode(i) = parse(3).Trim Then
+                    ZCounty(i) = parse(4).Trim
                     ' Pushing the loop variable past the upper bound ends the For loop at its next
                     ' test. Every search below exits the same way.
                     i = ZCode.Length + 1
@@ -323,7 +323,7 @@ Module Module1
             If parse(4).Substring(0, 1) = "A" And (CALLSIGN = "A" Or CALLSIGN = "ALL") Then
 
                 For i = permitnumber To Active.Length - 1
-                    If parse(1).ToString = Active(i) Then
+                    If parse(1) = Active(i) Then
                         ' Only licences whose first matching HD status is "A", in either case, are
                         ' kept.
                         If ActiveC(i).ToUpper = "A" Then
@@ -341,8 +341,8 @@ Module Module1
                                     ' 12345. With no match, latitude, longitude and county stay
                                     ' empty in the output row.
                                     If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
-                                        ALat(ACount) = ZLat(zipIndex).ToString
-                                        ALon(ACount) = ZLong(zipIndex).ToString
+                                        ALat(ACount) = ZLat(zipIndex)
+                                        ALon(ACount) = ZLong(zipIndex)
                                         ALC(ACount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
@@ -351,7 +351,7 @@ Module Module1
                             ' This uses the same start window as the status search. With no match
                             ' in AM data, the class column stays empty.
                             For classIndex = permitnumber To ClassH.Length - 1
-                                If parse(1).ToString = ClassH(classIndex) Then
+                                If parse(1) = ClassH(classIndex) Then
                                     AClass(ACount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If
@@ -369,7 +369,7 @@ Module Module1
             If parse(4).Substring(0, 1) = "K" And (CALLSIGN = "K" Or CALLSIGN = "ALL") Then
 
                 For i = permitnumber To Active.Length - 1
-                    If parse(1).ToString = Active(i) Then
+                    If parse(1) = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             KCount += 1
                             If parse.Length > 17 Then
@@ -378,15 +378,15 @@ Module Module1
                                 KAdd(KCount) = (parse(16) & ", " & parse(17))
                                 For zipIndex = 1 To ZCode.Length - 1
                                     If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
-                                        KLat(KCount) = ZLat(zipIndex).ToString
-                                        KLon(KCount) = ZLong(zipIndex).ToString
+                                        KLat(KCount) = ZLat(zipIndex)
+                                        KLon(KCount) = ZLong(zipIndex)
                                         KLC(KCount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
                                 Next
                             End If
                             For classIndex = permitnumber To ClassH.Length - 1
-                                If parse(1).ToString = ClassH(classIndex) Then
+                                If parse(1) = ClassH(classIndex) Then
                                     KClass(KCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If
@@ -402,7 +402,7 @@ Module Module1
             If parse(4).Substring(0, 1) = "N" And (CALLSIGN = "N" Or CALLSIGN = "ALL") Then
 
                 For i = permitnumber To Active.Length - 1
-                    If parse(1).ToString = Active(i) Then
+                    If parse(1) = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             NCount += 1
                             If parse.Length > 17 Then
@@ -411,15 +411,15 @@ Module Module1
                                 NAdd(NCount) = (parse(16) & ", " & parse(17))
                                 For zipIndex = 1 To ZCode.Length - 1
                                     If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
-                                        NLat(NCount) = ZLat(zipIndex).ToString
-                                        NLon(NCount) = ZLong(zipIndex).ToString
+                                        NLat(NCount) = ZLat(zipIndex)
+                                        NLon(NCount) = ZLong(zipIndex)
                                         NLC(NCount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
                                 Next
                             End If
                             For classIndex = permitnumber To ClassH.Length - 1
-                                If parse(1).ToString = ClassH(classIndex) Then
+                                If parse(1) = ClassH(classIndex) Then
                                     NClass(NCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If
@@ -431,7 +431,7 @@ Module Module1
             End If
             If parse(4).Substring(0, 1) = "W" And (CALLSIGN = "W" Or CALLSIGN = "ALL") Then
                 For i = permitnumber To Active.Length - 1
-                    If parse(1).ToString = Active(i) Then
+                    If parse(1) = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             WCount += 1
                             If parse.Length > 17 Then
@@ -441,15 +441,15 @@ Module Module1
 
                                 For zipIndex = 1 To ZCode.Length - 1
                                     If ZCode(zipIndex) IsNot Nothing AndAlso ZCode(zipIndex) = Left(parse(18), 5) Then
-                                        WLat(WCount) = ZLat(zipIndex).ToString
-                                        WLon(WCount) = ZLong(zipIndex).ToString
+                                        WLat(WCount) = ZLat(zipIndex)
+                                        WLon(WCount) = ZLong(zipIndex)
                                         WLC(WCount) = ZCounty(zipIndex)
                                         zipIndex = ZCode.Length + 1
                                     End If
                                 Next
                             End If
                             For classIndex = permitnumber To ClassH.Length - 1
-                                If parse(1).ToString = ClassH(classIndex) Then
+                                If parse(1) = ClassH(classIndex) Then
                                     WClass(WCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
                                 End If
