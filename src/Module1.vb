@@ -77,7 +77,7 @@ Module Module1
 
         Console.WriteLine("")
         Console.WriteLine("File Date Status (for information only):")
-        Dim permitnumber As Long
+        Dim windowStart As Long
         Dim zipIndex As Long
         Dim classIndex As Long
         Dim bdate As DateTime
@@ -311,9 +311,9 @@ Module Module1
         While sr4.Peek <> -1
             lineCount += 1
             If lineCount > 20000 Then
-                permitnumber = lineCount - 19000
+                windowStart = lineCount - 19000
             Else
-                permitnumber = 1
+                windowStart = 1
             End If
             line = sr4.ReadLine
             Calls_Count += 1
@@ -322,7 +322,7 @@ Module Module1
             ' than A, K, N, W or ALL leaves every count at zero.
             If parse(4).Substring(0, 1) = "A" And (CALLSIGN = "A" Or CALLSIGN = "ALL") Then
 
-                For i = permitnumber To Active.Length - 1
+                For i = windowStart To Active.Length - 1
                     If parse(1) = Active(i) Then
                         ' Only licences whose first matching HD status is "A", in either case, are
                         ' kept.
@@ -350,7 +350,7 @@ Module Module1
                             End If
                             ' This uses the same start window as the status search. With no match
                             ' in AM data, the class column stays empty.
-                            For classIndex = permitnumber To ClassH.Length - 1
+                            For classIndex = windowStart To ClassH.Length - 1
                                 If parse(1) = ClassH(classIndex) Then
                                     AClass(ACount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
@@ -368,7 +368,7 @@ Module Module1
             End If
             If parse(4).Substring(0, 1) = "K" And (CALLSIGN = "K" Or CALLSIGN = "ALL") Then
 
-                For i = permitnumber To Active.Length - 1
+                For i = windowStart To Active.Length - 1
                     If parse(1) = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             KCount += 1
@@ -385,7 +385,7 @@ Module Module1
                                     End If
                                 Next
                             End If
-                            For classIndex = permitnumber To ClassH.Length - 1
+                            For classIndex = windowStart To ClassH.Length - 1
                                 If parse(1) = ClassH(classIndex) Then
                                     KClass(KCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
@@ -401,7 +401,7 @@ Module Module1
 
             If parse(4).Substring(0, 1) = "N" And (CALLSIGN = "N" Or CALLSIGN = "ALL") Then
 
-                For i = permitnumber To Active.Length - 1
+                For i = windowStart To Active.Length - 1
                     If parse(1) = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             NCount += 1
@@ -418,7 +418,7 @@ Module Module1
                                     End If
                                 Next
                             End If
-                            For classIndex = permitnumber To ClassH.Length - 1
+                            For classIndex = windowStart To ClassH.Length - 1
                                 If parse(1) = ClassH(classIndex) Then
                                     NClass(NCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
@@ -430,7 +430,7 @@ Module Module1
                 Next
             End If
             If parse(4).Substring(0, 1) = "W" And (CALLSIGN = "W" Or CALLSIGN = "ALL") Then
-                For i = permitnumber To Active.Length - 1
+                For i = windowStart To Active.Length - 1
                     If parse(1) = Active(i) Then
                         If ActiveC(i).ToUpper = "A" Then
                             WCount += 1
@@ -448,7 +448,7 @@ Module Module1
                                     End If
                                 Next
                             End If
-                            For classIndex = permitnumber To ClassH.Length - 1
+                            For classIndex = windowStart To ClassH.Length - 1
                                 If parse(1) = ClassH(classIndex) Then
                                     WClass(WCount) = ClassC(classIndex).ToString
                                     classIndex = ClassH.Length + 1
